@@ -12,6 +12,7 @@ Partial Public Class ShapeToolPanel
 
     Public Sub New()
         InitializeComponent()
+        CalloutLocationComboBox.ItemsSource = [Enum].GetValues(GetType(CalloutLocation))
 
         ' 绑定所有控件的事件到同一个处理器
         AddHandler ShapeTypeComboBox.SelectionChanged, AddressOf OnControlValueChanged
