@@ -104,13 +104,13 @@ Partial Public Class ShapeToolPanel
         ' Reordering the items changes which panels show. Case Else also covers -1, meaning no
         ' selection.
         Select Case ShapeTypeComboBox.SelectedIndex
-            Case 0 ' 矩形
+            Case ShapeObjectType.Square ' 矩形
                 CornerRadiusPanel.Visibility = Visibility.Visible
                 ArrowDetailPanel.Visibility = Visibility.Collapsed
-            Case 1 ' 椭圆
+            Case ShapeObjectType.Ellipse ' 椭圆
                 CornerRadiusPanel.Visibility = Visibility.Collapsed
                 ArrowDetailPanel.Visibility = Visibility.Collapsed
-            Case 2 ' 箭头
+            Case ShapeObjectType.Arrow ' 箭头
                 CornerRadiusPanel.Visibility = Visibility.Collapsed
                 ArrowDetailPanel.Visibility = Visibility.Visible
             Case Else
@@ -119,7 +119,7 @@ Partial Public Class ShapeToolPanel
         End Select
 
 
-        If ShapeTypeComboBox.SelectedIndex = 2 Then ' 如果选中的是Arrow
+        If ShapeTypeComboBox.SelectedIndex = ShapeObjectType.Arrow Then ' 如果选中的是Arrow
             ' Unchecking raises Unchecked, which re-enters OnControlValueChanged, so the host can
             ' get SettingsChanged twice for one change to Arrow.
             EnableCalloutCheckBox.IsChecked = False      ' 强制不选中
