@@ -17,7 +17,7 @@ Public Class LayerState2D
         Me.IsCanvas = False
         Me.CanvasColor = Colors.Transparent
         Me.IsFixed = False
-        Me.Type = LayerType.Image ' <<< 型推論に任せず、ここでデフォルト値を明示的に代入
+        Me.Type = LayerType.Image ' 型推論に任せず、ここでデフォルト値を明示的に代入
         Me.ImageWidth = 0
         Me.ImageHeight = 0
         Me.Center = New Point(0, 0)
@@ -54,7 +54,7 @@ Public Class LayerState2D
         Me.ArrowHeadSize = 0.3
         Me.ArrowBodySize = 0.4
         Me.IsCalloutEnabled = False
-        Me.CalloutPosition = CalloutLocation.Left ' <<< ここで初期値を Left に設定
+        Me.CalloutPosition = CalloutLocation.Left ' ここで初期値を Left に設定
     End Sub
 
 

@@ -58,7 +58,7 @@ Partial Public Class ShapeToolPanel
 
         CornerRadiusText.Text = CornerRadiusSlider.Value.ToString("F0")
 
-        ' THEN, proceed with the general UI update.
+        ' Then the general UI update.
         UpdateAllTextDisplays()
         UpdateAllVisibilities()
         RaiseEvent SettingsChanged(Me, EventArgs.Empty)

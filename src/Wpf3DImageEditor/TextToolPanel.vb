@@ -143,7 +143,7 @@ Public Class TextToolPanel
             SelectedStyle = If(fontDialog.Font.Italic, FontStyles.Italic, FontStyles.Normal)
 
 
-            UpdateAllTextDisplays()  ' ★ 見た目更新
+            UpdateAllTextDisplays() ' 見た目更新
 
             RaiseEvent SettingsChanged(Me, EventArgs.Empty)
         End If
