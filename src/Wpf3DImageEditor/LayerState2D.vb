@@ -272,7 +272,7 @@ Public Class LayerState2D
     Public Property ShadowOpacity As Double
     ''' <summary>
     ''' フォントサイズに対する影の深さの比率
-    ''' <summary>
+    ''' </summary>
     Public Property ShadowDepthRatio As Double
     ''' <summary>
     ''' フォントサイズを基準とした影の深さ (IsRelativeSizingに基づき内部状態とここから導出)
@@ -360,7 +360,7 @@ Public Class LayerState2D
     ''' </summary>
     Public Property ArrowHeadSize As Double ' 矢印の矢じり、図形の高さの何割か
     ''' <summary>
-    ''' 矢印の矢印の尾部分の幅(ShapeObjectType.Arrow)")の時に相対評価される
+    ''' 矢印の矢印の尾部分の幅(ShapeObjectType.Arrow) の時に相対評価される
     ''' </summary>
     Public Property ArrowBodySize As Double ' 矢印の尾、図形の高さの何割か
 
